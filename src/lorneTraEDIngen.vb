@@ -15,6 +15,7 @@ Public Class lorneTraEDIngen
     Protected Overrides Sub OnStart(ByVal args() As String)
 
         AutoLog = False
+        If args.Length > 0 Then cijeliPut = args(0)
         Dim neki_cekanje As DateTime = DateAdd(DateInterval.Second, 2, DateTime.Now)
         Do
             Thread.Sleep(1)
