@@ -25,6 +25,8 @@ Public Class lorneTraEDIngenTests
 
         Using servis As New PokrenutServis(folder)
             Assert.True(servis.ImaUnos(1000, folder))
+            ' the watcher is made just after entry 1000 and gives no sign of its own
+            Threading.Thread.Sleep(500)
 
             File.WriteAllText(ngenisi, program & vbLf & "Microsoft Windows x64" & vbLf)
             Assert.True(PokrenutServis.Dok(Function() File.Exists(program & "ran") AndAlso Not File.Exists(ngenisi)))
