@@ -54,7 +54,12 @@ Public Class lorneTraEDIngen
 
         EventLog.WriteEntry(My.Application.Info.AssemblyName, "Dosao fajl", EventLogEntryType.Information, 100)
 
-        Dim bajtovi() As Byte = File.ReadAllBytes(cijeliPut & "ngenisi.txt")
+        Dim bajtovi() As Byte
+        Try
+            bajtovi = File.ReadAllBytes(cijeliPut & "ngenisi.txt")
+        Catch ex As Exception
+            bajtovi = New Byte() {}
+        End Try
 
         Dim vezanKaMemylu As New MemoryStream(bajtovi)
         vezanKaMemylu.Position = 0

@@ -32,13 +32,13 @@ Public Class PokrenutServis
         Return uslov()
     End Function
 
-    ' True once the event log holds an entry with this id whose text holds poruka.
-    Public Function ImaUnos(ByVal id As Integer, ByVal poruka As String) As Boolean
-        Return Dok(Function() Directory.GetFiles(dnevnik, "*.log", SearchOption.AllDirectories).Any(
+    ' True once the event log holds koliko entries with this id whose text holds poruka.
+    Public Function ImaUnos(ByVal id As Integer, ByVal poruka As String, Optional ByVal koliko As Integer = 1) As Boolean
+        Return Dok(Function() Directory.GetFiles(dnevnik, "*.log", SearchOption.AllDirectories).Count(
             Function(f)
                 Dim unos As String = File.ReadAllText(f)
                 Return unos.StartsWith("InstanceID: " & id & vbLf) AndAlso unos.Contains(poruka)
-            End Function))
+            End Function) >= koliko)
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose

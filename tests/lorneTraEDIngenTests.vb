@@ -40,6 +40,12 @@ Public Class lorneTraEDIngenTests
             File.Delete(ngenisi)
             File.WriteAllText(ngenisi, folder & vbLf & "Microsoft Windows x64" & vbLf)
             Assert.True(servis.ImaUnos(114, "Ne postoji NG.bat"))
+
+            ' a file gone before the service reads it is refused like one without its lines
+            File.Delete(ngenisi)
+            File.WriteAllText(ngenisi, program & vbLf & "Microsoft Windows x64" & vbLf)
+            File.Delete(ngenisi)
+            Assert.True(servis.ImaUnos(103, "Nema LineWin puta ili verzije", 2))
         End Using
     End Sub
 
