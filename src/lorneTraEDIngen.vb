@@ -141,6 +141,8 @@ Public Class lorneTraEDIngen
             End If
         Catch ex As Exception
             EventLog.WriteEntry(My.Application.Info.AssemblyName, "nesto nece Ngen" & ex.ToString, EventLogEntryType.Information, 110)
+        Finally
+            begNgen.Dispose()
         End Try
 
     End Sub
