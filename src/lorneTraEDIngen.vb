@@ -10,7 +10,7 @@ Public Class lorneTraEDIngen
     Dim dir_provjere As DirectoryInfo
     Dim cijeliPut As String = "C:\Temp\"
 
-    Private Delegate Sub ExecuteNGENDelegat(ByVal fajla As String)
+    Private Delegate Sub ExecuteNGENDelegat(ByVal tacnoImeFajla As String)
 
     Protected Overrides Sub OnStart(ByVal args() As String)
 
@@ -124,10 +124,10 @@ Public Class lorneTraEDIngen
 
     End Sub
 
-    Private Sub BeginNgenisanje(ByVal tacnoImeFajle As String)
+    Private Sub BeginNgenisanje(ByVal tacnoImeFajla As String)
 
         Dim begNgen As New Process()
-        begNgen.StartInfo.FileName = tacnoImeFajle
+        begNgen.StartInfo.FileName = tacnoImeFajla
 
         If System.Environment.OSVersion.Version.Major >= 6 Then begNgen.StartInfo.Verb = "runas"
 
